@@ -1,0 +1,78 @@
+Option Explicit On
+Imports System.Data.OleDb
+
+'State and data access that the gadget's calls share.
+Public Module Globals
+
+    Public gs_UserID As String = ""
+    Public gs_DataProvider As String
+    Public cnGlobal As OleDbConnection
+    Public gb_SecurityOn As Boolean
+    Public gi_MainSec(49) As Integer
+    Public gi_TimeEntrySec(49) As Integer
+
+    Public Sub getBQConnectString(ByRef ps_ConnectString As String, ByRef ps_DataProvider As String)
+        ps_ConnectString = My.Settings.ConnectString
+        ps_DataProvider = My.Settings.DataProvider
+        gs_DataProvider = ps_DataProvider
+    End Sub
+
+    Public Sub gp_cnGlobal(ByVal pb_Open As Boolean)
+        If cnGlobal Is Nothing Then
+            Dim ls_ConnectString As String = ""
+            getBQConnectString(ls_ConnectString, "")
+            cnGlobal = New OleDbConnection(ls_ConnectString)
+        End If
+        If pb_Open And cnGlobal.State <> ConnectionState.Open Then
+            cnGlobal.Open()
+        End If
+    End Sub
+
+    Public Function gf_ExecuteQueryScalar(ByVal ps_SQL As String, ByVal po_Connection As OleDbConnection) As Object
+        Return New OleDbCommand(ps_SQL, po_Connection).ExecuteScalar
+    End Function
+
+    Public Function gf_GetDataTable(ByVal ps_SQL As String, ByVal po_Connection As OleDbConnection) As DataTable
+        Try
+            Dim lo_Table As New DataTable
+            Using lo_Reader = New OleDbCommand(ps_SQL, po_Connection).ExecuteReader
+                lo_Table.Load(lo_Reader)
+            End Using
+            Return lo_Table
+        Catch exp As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function checkLogin(ByVal ps_UserID As String, ByVal ps_Password As String) As Boolean
+        gp_cnGlobal(True)
+        Dim lo_Cmd As New OleDbCommand("SELECT count(*) FROM Security WHERE UserID = ? AND Password = ?;", cnGlobal)
+        lo_Cmd.Parameters.AddWithValue("@UserID", ps_UserID)
+        lo_Cmd.Parameters.AddWithValue("@Password", ps_Password)
+        Return lo_Cmd.ExecuteScalar > 0
+    End Function
+
+    'The user's security profile; security is on where there is one.
+    Public Function gf_getSecuritySettings(ByVal pi_Module As Integer, ByVal ps_UserID As String, ByRef ps_SecName As String, ByRef ps_DataProvider As String) As Boolean
+        Dim lo_Cmd As New OleDbCommand("SELECT SecName FROM Security WHERE UserID = ?;", cnGlobal)
+        lo_Cmd.Parameters.AddWithValue("@UserID", ps_UserID)
+        ps_SecName = "" & lo_Cmd.ExecuteScalar
+        gb_SecurityOn = ps_SecName <> ""
+        Return gb_SecurityOn
+    End Function
+
+    'Settings holds a digit a right, 1 allowed, the first being right 0.
+    Public Sub gp_SetModuleSettings(ByVal pi_Module As Integer, ByVal ps_SecName As String)
+        Dim lo_Cmd As New OleDbCommand("SELECT Settings FROM SecuritySettings WHERE SecName = ? AND ModuleID = ?;", cnGlobal)
+        lo_Cmd.Parameters.AddWithValue("@SecName", ps_SecName)
+        lo_Cmd.Parameters.AddWithValue("@ModuleID", pi_Module)
+        Dim ls_Settings As String = "" & lo_Cmd.ExecuteScalar
+        Dim li_Sec(49) As Integer
+        For i As Integer = 0 To Math.Min(ls_Settings.Length, 50) - 1
+            li_Sec(i) = Val(ls_Settings.Chars(i))
+        Next
+        If pi_Module = 0 Then gi_MainSec = li_Sec
+        If pi_Module = 8 Then gi_TimeEntrySec = li_Sec
+    End Sub
+
+End Module
