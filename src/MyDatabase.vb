@@ -89,7 +89,7 @@ Public Class MyDatabase
         Dim JSONWriter As New JsonTextWriter()
         Dim i As Integer
         JSONWriter.WriteStartArray()
-        For i = 1 To array.Length - 2 Step 1
+        For i = 0 To array.Length - 2 Step 1
             JSONWriter.WriteString(array(i)(0))
         Next i
         JSONWriter.WriteEndArray()
