@@ -185,7 +185,7 @@ Public Class MyDatabase
     End Function
 
     Public Function Log(ByVal hours As Integer, ByVal minutes As Integer, ByVal seconds As Integer, ByVal projectId As String, ByVal employeeId As String, ByVal activityId As String, ByVal description As String, ByVal pMemo As String)
-        Return True
+        Return saveTimeEntry(Today.ToShortDateString, hours + minutes / 60 + seconds / 3600, activityId, employeeId, projectId, description, pMemo)
     End Function
 
     Public Function saveTimeEntry(ByVal pDate As String, ByVal pHours As String, _
