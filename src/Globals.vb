@@ -32,10 +32,14 @@ Public Module Globals
         Return New OleDbCommand(ps_SQL, po_Connection).ExecuteScalar
     End Function
 
-    Public Function gf_GetDataTable(ByVal ps_SQL As String, ByVal po_Connection As OleDbConnection) As DataTable
+    Public Function gf_GetDataTable(ByVal ps_SQL As String, ByVal po_Connection As OleDbConnection, ByVal ParamArray po_Values() As Object) As DataTable
         Try
             Dim lo_Table As New DataTable
-            Using lo_Reader = New OleDbCommand(ps_SQL, po_Connection).ExecuteReader
+            Dim lo_Cmd As New OleDbCommand(ps_SQL, po_Connection)
+            For Each lo_Value As Object In po_Values
+                lo_Cmd.Parameters.AddWithValue("?", lo_Value)
+            Next
+            Using lo_Reader = lo_Cmd.ExecuteReader
                 lo_Table.Load(lo_Reader)
             End Using
             Return lo_Table

@@ -100,6 +100,7 @@ Public Class MyDatabase
     Public Function GetProjects() As String
 
         Dim vSQL As String = "SELECT ProjectID + ' ; ' + ProjectName As ID FROM Project ORDER BY ProjectID;"
+        Dim vParams As Object() = {}
 
 
         If ((gs_UserID.ToUpper <> "SUPERVISOR") And gb_SecurityOn) Then
@@ -111,12 +112,13 @@ Public Class MyDatabase
                 'user can see only projects they belong to
                 vSQL = "SELECT ProjectID + ' ; ' + ProjectName As ID FROM Project "
                 vSQL += "INNER JOIN EmployeeControl ON EmployeeControl.ControlID = Project.ProjectID "
-                vSQL += "WHERE ControlType = 1 "
+                vSQL += "WHERE ControlType = 1 AND EmployeeControl.EmployeeID = ? "
                 vSQL += "ORDER BY ProjectID;"
+                vParams = {gs_UserID}
             End If
         End If
         Dim dt As New DataTable
-        dt = gf_GetDataTable(vSQL, cnGlobal)
+        dt = gf_GetDataTable(vSQL, cnGlobal, vParams)
         If Not dt Is Nothing Then
             Dim array(dt.Rows.Count) As DataRow
             dt.Rows.CopyTo(array, 0)
@@ -157,6 +159,7 @@ Public Class MyDatabase
 
     Public Function GetActivities() As String
         Dim vSQL As String = "SELECT ActivityID + ' ; ' + ActivityDescription as ID FROM Activity ORDER BY ActivityID;"
+        Dim vParams As Object() = {}
 
         If ((gs_UserID.ToUpper <> "SUPERVISOR") And gb_SecurityOn) Then
             'User does not have permission to log time
@@ -167,13 +170,14 @@ Public Class MyDatabase
                 'user can see only activities they belong to
                 vSQL = "SELECT ActivityID + ' ; ' + ActivityDescription as ID FROM Activity "
                 vSQL += "INNER JOIN EmployeeControl ON EmployeeControl.ControlID = Activity.ActivityID "
-                vSQL += "WHERE ControlType = 2 "
+                vSQL += "WHERE ControlType = 2 AND EmployeeControl.EmployeeID = ? "
                 vSQL += "ORDER BY ActivityID;"
+                vParams = {gs_UserID}
             End If
         End If
 
         Dim dt As New DataTable
-        dt = gf_GetDataTable(vSQL, cnGlobal)
+        dt = gf_GetDataTable(vSQL, cnGlobal, vParams)
         If Not dt Is Nothing Then
             Dim array(dt.Rows.Count) As DataRow
             dt.Rows.CopyTo(array, 0)

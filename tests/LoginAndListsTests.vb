@@ -6,7 +6,7 @@ Public Class LoginAndListsTests
         "INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, BQUser) VALUES ('E1', 'Ann', 'Lee', 1), ('E2', 'Bob', 'Ray', 0); " &
         "INSERT INTO Project VALUES ('P1', 'Web'), ('P2', 'Audit'); " &
         "INSERT INTO Activity VALUES ('A1', 'Design', true), ('A2', 'Meeting', false); " &
-        "INSERT INTO EmployeeControl VALUES ('E1', 1, 'P2'), ('E1', 2, 'A2'); "
+        "INSERT INTO EmployeeControl VALUES ('E1', 1, 'P2'), ('E1', 2, 'A2'), ('E2', 1, 'P1'), ('E2', 2, 'A1'); "
 
     'E1 logs in with the given main (module 0) and time-entry (module 8) rights.
     Private Function Restricted(ByVal mainRights As String, ByVal timeEntryRights As String) As MyDatabase
