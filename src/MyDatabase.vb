@@ -274,7 +274,7 @@ Public Class MyDatabase
         Dim lbRet As Boolean = ltTimeEntry.InsertTimeEntry
         saveTimeEntry = ltTimeEntry.ReturnMessage
 
-        Return lbRet
+        Return saveTimeEntry
 
     End Function
 

@@ -9,7 +9,7 @@ Public Class TimeEntryTests
 
     <Fact>
     Public Sub SaveTimeEntry_WritesTheRowWithTheEmployeesRates()
-        Assert.Equal("True", Supervisor().saveTimeEntry("12/15/2026", "2.5", "A1", "E1", "P1", "Design", "memo"))
+        Assert.Equal("Time entry saved.", Supervisor().saveTimeEntry("12/15/2026", "2.5", "A1", "E1", "P1", "Design", "memo"))
         Assert.Equal("2026-12-15|2.5|E1|P1|A1|Design|memo|t|120|80", CStr(Scalar("SELECT concat_ws('|', TEDate::date, TEHours, " &
             "EmployeeID, ProjectID, ActivityID, Description, Memo, Billable, BillRate, CostRate) FROM TimeEntry")))
     End Sub
@@ -24,7 +24,7 @@ Public Class TimeEntryTests
 
     <Fact>
     Public Sub Log_SavesTheStopwatchTimeDatedToday()
-        Assert.Equal("True", CStr(Supervisor().Log(1, 30, 0, "P1", "E1", "A1", "Timer", "")))
+        Assert.Equal("Time entry saved.", CStr(Supervisor().Log(1, 30, 0, "P1", "E1", "A1", "Timer", "")))
         Assert.Equal(Today, CDate(Scalar("SELECT TEDate FROM TimeEntry WHERE TEHours = 1.5")))
     End Sub
 End Class
