@@ -244,7 +244,9 @@ Public Class MyDatabase
         ltTimeEntry.GetCorrectRates = New RatesForTimeEntry(cnGlobal)
         ltTimeEntry.IsOverTime = False
         ltTimeEntry.ExtraWork = 0
-        ltTimeEntry.Billable = ltTimeEntry.ActivityTable.Rows(0).Item("ActivityBillable")
+        If ltTimeEntry.ActivityTable.Rows.Count > 0 Then
+            ltTimeEntry.Billable = ltTimeEntry.ActivityTable.Rows(0).Item("ActivityBillable")
+        End If
         ltTimeEntry.Tax1 = 0
         ltTimeEntry.Tax2 = 0
         ltTimeEntry.Tax3 = 0
