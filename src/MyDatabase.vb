@@ -203,7 +203,6 @@ Public Class MyDatabase
 
         saveTimeEntry = ""
 
-        Dim lsDate As String = pDate
         Dim lbIsOvertime As Boolean = False
 
         If Not lbIsOvertime Then
@@ -213,13 +212,10 @@ Public Class MyDatabase
             End If
         End If
 
-        If CType(pHours, Double) < 0 Or CType(pHours, Double) < 0 Then
+        If CType(pHours, Double) < 0 Then
             saveTimeEntry = "Negative Time Entry is not allowed."
             Return saveTimeEntry
         End If
-
-        Dim lsActivity As String = pActivity
-
 
         Dim ltTimeEntry As BQTimeEntry.TimeEntry
         If gs_DataProvider.ToUpper = "JET" Then
@@ -273,7 +269,7 @@ Public Class MyDatabase
 
         ltTimeEntry.ApprovalStatus = 0
 
-        Dim lbRet As Boolean = ltTimeEntry.InsertTimeEntry
+        ltTimeEntry.InsertTimeEntry()
         saveTimeEntry = ltTimeEntry.ReturnMessage
 
         Return saveTimeEntry
