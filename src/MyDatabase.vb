@@ -30,8 +30,7 @@ Public Class MyDatabase
                         Dim vCmd As OleDbCommand
                         vCmd = New OleDbCommand(vSQL, cnGlobal)
                         vCmd.Parameters.AddWithValue("@EmployeeID", pUserID.Trim())
-                        Dim vObj1 As Object = vCmd.ExecuteScalar
-                        li_BQuser = vObj1
+                        li_BQuser = vCmd.ExecuteScalar
                     End If
 
                     If li_BQuser = 0 Then
