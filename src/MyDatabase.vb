@@ -116,8 +116,7 @@ Public Class MyDatabase
                 vParams = {gs_UserID}
             End If
         End If
-        Dim dt As New DataTable
-        dt = gf_GetDataTable(vSQL, cnGlobal, vParams)
+        Dim dt As DataTable = gf_GetDataTable(vSQL, cnGlobal, vParams)
         If Not dt Is Nothing Then
             Dim array(dt.Rows.Count) As DataRow
             dt.Rows.CopyTo(array, 0)
@@ -143,8 +142,7 @@ Public Class MyDatabase
             End If
         End If
 
-        Dim dt As New DataTable
-        dt = gf_GetDataTable(vSQL, cnGlobal)
+        Dim dt As DataTable = gf_GetDataTable(vSQL, cnGlobal)
         If Not dt Is Nothing Then
             Dim array(dt.Rows.Count) As DataRow
             dt.Rows.CopyTo(array, 0)
@@ -175,8 +173,7 @@ Public Class MyDatabase
             End If
         End If
 
-        Dim dt As New DataTable
-        dt = gf_GetDataTable(vSQL, cnGlobal, vParams)
+        Dim dt As DataTable = gf_GetDataTable(vSQL, cnGlobal, vParams)
         If Not dt Is Nothing Then
             Dim array(dt.Rows.Count) As DataRow
             dt.Rows.CopyTo(array, 0)
