@@ -88,7 +88,7 @@ Public Class MyDatabase
         Dim JSONWriter As New JsonTextWriter()
         Dim i As Integer
         JSONWriter.WriteStartArray()
-        For i = 0 To array.Length - 2 Step 1
+        For i = 0 To array.Length - 2
             JSONWriter.WriteString(array(i)(0))
         Next i
         JSONWriter.WriteEndArray()
@@ -224,8 +224,7 @@ Public Class MyDatabase
         ltTimeEntry.ProjectTable = gf_GetDataTable("Select * FROM Project WHERE ProjectID='" & Replace(pProject, "'", "''") & "'", cnGlobal)
         ltTimeEntry.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
 
-        If pTEDescription = String.Empty Then
-        Else
+        If pTEDescription <> String.Empty Then
             If (pTEDescription.Length > 50) Then
                 pTEDescription = pTEDescription.Substring(0, 50)
             End If
