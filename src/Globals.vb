@@ -72,7 +72,7 @@ Public Module Globals
         lo_Cmd.Parameters.AddWithValue("@ModuleID", pi_Module)
         Dim ls_Settings As String = "" & lo_Cmd.ExecuteScalar
         Dim li_Sec(49) As Integer
-        For i As Integer = 0 To Math.Min(ls_Settings.Length, 50) - 1
+        For i As Integer = 0 To Math.Min(ls_Settings.Length, li_Sec.Length) - 1
             li_Sec(i) = Val(ls_Settings.Chars(i))
         Next
         If pi_Module = 0 Then gi_MainSec = li_Sec
