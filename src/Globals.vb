@@ -28,8 +28,12 @@ Public Module Globals
         End If
     End Sub
 
-    Public Function gf_ExecuteQueryScalar(ByVal ps_SQL As String, ByVal po_Connection As OleDbConnection) As Object
-        Return New OleDbCommand(ps_SQL, po_Connection).ExecuteScalar
+    Public Function gf_ExecuteQueryScalar(ByVal ps_SQL As String, ByVal po_Connection As OleDbConnection, ByVal ParamArray po_Values() As Object) As Object
+        Dim lo_Cmd As New OleDbCommand(ps_SQL, po_Connection)
+        For Each lo_Value As Object In po_Values
+            lo_Cmd.Parameters.AddWithValue("?", lo_Value)
+        Next
+        Return lo_Cmd.ExecuteScalar
     End Function
 
     Public Function gf_GetDataTable(ByVal ps_SQL As String, ByVal po_Connection As OleDbConnection, ByVal ParamArray po_Values() As Object) As DataTable
@@ -50,27 +54,19 @@ Public Module Globals
 
     Public Function checkLogin(ByVal ps_UserID As String, ByVal ps_Password As String) As Boolean
         gp_cnGlobal(True)
-        Dim lo_Cmd As New OleDbCommand("SELECT count(*) FROM Security WHERE UserID = ? AND Password = ?;", cnGlobal)
-        lo_Cmd.Parameters.AddWithValue("@UserID", ps_UserID)
-        lo_Cmd.Parameters.AddWithValue("@Password", ps_Password)
-        Return lo_Cmd.ExecuteScalar > 0
+        Return gf_ExecuteQueryScalar("SELECT count(*) FROM Security WHERE UserID = ? AND Password = ?;", cnGlobal, ps_UserID, ps_Password) > 0
     End Function
 
     'The user's security profile; security is on where there is one.
     Public Function gf_getSecuritySettings(ByVal pi_Module As Integer, ByVal ps_UserID As String, ByRef ps_SecName As String, ByRef ps_DataProvider As String) As Boolean
-        Dim lo_Cmd As New OleDbCommand("SELECT SecName FROM Security WHERE UserID = ?;", cnGlobal)
-        lo_Cmd.Parameters.AddWithValue("@UserID", ps_UserID)
-        ps_SecName = "" & lo_Cmd.ExecuteScalar
+        ps_SecName = "" & gf_ExecuteQueryScalar("SELECT SecName FROM Security WHERE UserID = ?;", cnGlobal, ps_UserID)
         gb_SecurityOn = ps_SecName <> ""
         Return gb_SecurityOn
     End Function
 
     'Settings holds a digit a right, 1 allowed, the first being right 0.
     Public Sub gp_SetModuleSettings(ByVal pi_Module As Integer, ByVal ps_SecName As String)
-        Dim lo_Cmd As New OleDbCommand("SELECT Settings FROM SecuritySettings WHERE SecName = ? AND ModuleID = ?;", cnGlobal)
-        lo_Cmd.Parameters.AddWithValue("@SecName", ps_SecName)
-        lo_Cmd.Parameters.AddWithValue("@ModuleID", pi_Module)
-        Dim ls_Settings As String = "" & lo_Cmd.ExecuteScalar
+        Dim ls_Settings As String = "" & gf_ExecuteQueryScalar("SELECT Settings FROM SecuritySettings WHERE SecName = ? AND ModuleID = ?;", cnGlobal, ps_SecName, pi_Module)
         Dim li_Sec(49) As Integer
         For i As Integer = 0 To Math.Min(ls_Settings.Length, li_Sec.Length) - 1
             li_Sec(i) = Val(ls_Settings.Chars(i))
